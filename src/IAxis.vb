@@ -1,0 +1,28 @@
+''' <summary>
+''' This is an axis that maps model or percent units to pixel positions along its length.
+''' </summary>
+Public Interface IAxis
+
+    ''' <summary>Resize the axis (and plotzones) to the given value</summary>
+    Sub Resize(sizePx As Integer)
+
+    Sub RecalculateScale()
+
+    ''' <summary>Returns pixel value (from start) giving the proper unit</summary>
+    ''' <param name="unit">The unit to transform in pixel (can be model or percent unit, based on axis coordinate)</param>
+    Function GetPixel(unit As Double) As Integer
+
+    ''' <summary>zoom using unit fraction</summary>
+    Sub Zoom(zoomFrac As Double)
+End Interface
+
+
+''' <summary>
+''' Pan and Zoom receive the current mouse position in pixels.
+''' </summary>
+Public Interface IMouseAxis
+
+    Sub Pan(xMouseNow As Integer, yMouseNow As Integer)
+    Sub Zoom(xMouseNow As Integer, yMouseNow As Integer)
+
+End Interface

@@ -1,0 +1,32 @@
+Friend Class Tick_OADate
+    Implements ITick
+
+    Friend ReadOnly Property PosPixel As Integer
+    Friend ReadOnly Property Label As String
+    Friend Sub New(oadate As Double, pixel As Integer, axisSpan As Double)
+        ' Set outside the Try, so a tick whose label fails still keeps its position.
+        _PosPixel = pixel
+
+        Try
+            ' FromOADate throws for values outside the supported OADate range; the Catch below
+            ' then leaves an empty label.
+            Dim style_datetime As Date = Date.FromOADate(oadate)
+
+            Dim tempdate As New Date(0, 0, 1)
+            'Not simply 1 because that'll be 30 December 1899, whereas
+            'we'd like 28 April 1900, and this somehow makes a huge difference
+            Dim sixdays As Double = tempdate.ToOADate
+
+            If axisSpan < sixdays Then
+                'less than a few days, just show hh:mm:ss
+                _Label = style_datetime.ToString("HH:mm:ss")
+            Else
+                'more than a few days, show the date as well
+                _Label = style_datetime.ToString("MM/dd HH:mm:ss")
+            End If
+        Catch ex As Exception
+            'apparently, this happens. Usually because of an attempt to create a date prior to 1 Jan, 1900
+            _Label = ""
+        End Try
+    End Sub
+End Class
