@@ -5,11 +5,11 @@ Friend Class Axis_Double
 
 #Region "Properties"
 
-    Friend Property Inverted As Boolean
-    Friend Property Min As Double
-    Friend Property Max As Double
+    Friend Property Inverted As Boolean Implements IAxis.Inverted
+    Friend Property Min As Double Implements IAxis.Min
+    Friend Property Max As Double Implements IAxis.Max
     Private _pxsize As Integer
-    Friend ReadOnly Property PxSize As Integer
+    Friend ReadOnly Property PxSize As Integer Implements IAxis.PxSize
         Get
             Return _pxsize
         End Get
@@ -32,8 +32,8 @@ Friend Class Axis_Double
         End Get
     End Property
 
-    Friend Property TicksMain As ITick()
-    Friend Property TicksSec As ITick()
+    Friend Property TicksMain As ITick() Implements IAxis.TicksMain
+    Friend Property TicksSec As ITick() Implements IAxis.TicksSec
 
 #End Region
 

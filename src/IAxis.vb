@@ -14,6 +14,13 @@ Public Interface IAxis
 
     ''' <summary>zoom using unit fraction</summary>
     Sub Zoom(zoomFrac As Double)
+
+    Property Min As Double
+    Property Max As Double
+    ReadOnly Property Inverted As Boolean
+    ReadOnly Property PxSize As Integer
+    ReadOnly Property TicksMain As ITick()
+    ReadOnly Property TicksSec As ITick()
 End Interface
 
 
@@ -25,4 +32,18 @@ Public Interface IMouseAxis
     Sub Pan(xMouseNow As Integer, yMouseNow As Integer)
     Sub Zoom(xMouseNow As Integer, yMouseNow As Integer)
 
+    ''' <summary>The axis limits that the drag gives</summary>
+    ReadOnly Property X1 As Double
+    ReadOnly Property X2 As Double
+    ReadOnly Property Y1 As Double
+    ReadOnly Property Y2 As Double
+
+End Interface
+
+''' <summary>
+''' A tick mark of an axis: its pixel position along the axis and its label.
+''' </summary>
+Public Interface ITick
+    ReadOnly Property PosPixel As Integer
+    ReadOnly Property Label As String
 End Interface

@@ -8,10 +8,10 @@ Friend Class MouseAxis_DateTick
     Private XAxStart As Axis_DateTick
     Private YAxStart As Axis_Double
     Private XMouseStart, YMouseStart As Integer
-    Friend ReadOnly Property X1 As Double
-    Friend ReadOnly Property X2 As Double
-    Friend ReadOnly Property Y1 As Double
-    Friend ReadOnly Property Y2 As Double
+    Friend ReadOnly Property X1 As Double Implements IMouseAxis.X1
+    Friend ReadOnly Property X2 As Double Implements IMouseAxis.X2
+    Friend ReadOnly Property Y1 As Double Implements IMouseAxis.Y1
+    Friend ReadOnly Property Y2 As Double Implements IMouseAxis.Y2
 
     Friend Sub New(xAxis As IAxis, yAxis As Axis_Double, mouseX As Integer, mouseY As Integer)
         XAxStart = New Axis_DateTick(CLng(xAxis.Min), CLng(xAxis.Max), xAxis.Inverted, xAxis.PxSize)

@@ -5,10 +5,10 @@
 Friend Class Axis_OADate
     Implements IAxis
 
-    Friend Property Inverted As Boolean
-    Friend Property Min As Double
-    Friend Property Max As Double
-    Friend ReadOnly Property PxSize As Integer
+    Friend Property Inverted As Boolean Implements IAxis.Inverted
+    Friend Property Min As Double Implements IAxis.Min
+    Friend Property Max As Double Implements IAxis.Max
+    Friend ReadOnly Property PxSize As Integer Implements IAxis.PxSize
         Get
             Return _pxsize
         End Get
@@ -32,8 +32,8 @@ Friend Class Axis_OADate
         End Get
     End Property
 
-    Friend Property TicksMain As ITick()
-    Friend Property TicksSec As ITick()
+    Friend Property TicksMain As ITick() Implements IAxis.TicksMain
+    Friend Property TicksSec As ITick() Implements IAxis.TicksSec
 
     Friend Sub New(min As Double, max As Double, inverted As Boolean, Optional sizePx As Integer = 500)
         Me.Min = min
@@ -154,10 +154,10 @@ End Class
 Friend Class Axis_DateTick
     Implements IAxis
 
-    Friend Property Inverted As Boolean
-    Friend Property Min As Double
-    Friend Property Max As Double
-    Friend ReadOnly Property PxSize As Integer
+    Friend Property Inverted As Boolean Implements IAxis.Inverted
+    Friend Property Min As Double Implements IAxis.Min
+    Friend Property Max As Double Implements IAxis.Max
+    Friend ReadOnly Property PxSize As Integer Implements IAxis.PxSize
         Get
             Return _pxsize
         End Get
@@ -181,8 +181,8 @@ Friend Class Axis_DateTick
         End Get
     End Property
 
-    Friend Property TicksMain As ITick()
-    Friend Property TicksSec As ITick()
+    Friend Property TicksMain As ITick() Implements IAxis.TicksMain
+    Friend Property TicksSec As ITick() Implements IAxis.TicksSec
 
     Friend Sub New(min As Long, max As Long, inverted As Boolean, Optional sizePx As Integer = 500)
         Me.Min = min

@@ -1,8 +1,8 @@
 Friend Class Tick_OADate
     Implements ITick
 
-    Friend ReadOnly Property PosPixel As Integer
-    Friend ReadOnly Property Label As String
+    Friend ReadOnly Property PosPixel As Integer Implements ITick.PosPixel
+    Friend ReadOnly Property Label As String Implements ITick.Label
     Friend Sub New(oadate As Double, pixel As Integer, axisSpan As Double)
         ' Set outside the Try, so a tick whose label fails still keeps its position.
         _PosPixel = pixel
