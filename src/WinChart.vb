@@ -80,7 +80,7 @@ Public Class WinChart
     ''' </summary>
     Public Sub New(ui_dispatcher As System.Windows.Threading.Dispatcher, CapYMaxAt0 As Boolean)
         If ui_dispatcher IsNot Nothing Then
-            ui_dispatcher.Invoke(New System.Action(
+            ui_dispatcher.Invoke(DispatcherPriority.Send, New System.Action(
                 Sub()
                     defaultseries = New Series
                     _Chart = New Chart()
