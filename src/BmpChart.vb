@@ -53,7 +53,7 @@ Public Class BmpChart
     End Property
 
     ''' <summary>
-    ''' These apply only when AxisLocked is set; NaN leaves an X limit to the data.
+    ''' These apply when AxisLocked is set and in ZoomCustom; NaN leaves an X limit to the data.
     ''' </summary>
     Public Property DefaultXminValue As Double = Double.NaN Implements IAxChart.DefaultXminValue
     Public Property DefaultXmaxValue As Double = Double.NaN Implements IAxChart.DefaultXmaxValue
@@ -261,7 +261,12 @@ Public Class BmpChart
     Public Sub ShowSeries(series As AxSeries, main As Boolean) Implements IAxChart.ShowSeries
         If series Is Nothing OrElse SeriesList.Contains(series) = False OrElse displayedserieslist.Contains(series) Then Exit Sub
 
-        Call displayedserieslist.Add(series)
+        ' Main series are drawn after the others.
+        If main Then
+            Call displayedserieslist.Add(series)
+        Else
+            displayedserieslist.Insert(0, series)
+        End If
         ' Showing refits the axes; HideSeries leaves them as they are and redraws without the
         ' frame.
         AxisAuto()
@@ -318,8 +323,12 @@ Public Class BmpChart
 
     End Sub
 
+    ''' <summary>
+    ''' Shows the Default* limits as AxisAuto does while the axis is locked, whatever AxisLocked is.
+    ''' </summary>
     Public Sub ZoomCustom() Implements IAxChart.ZoomCustom
-
+        AxisAuto(Nothing, True)
+        Render(False)
     End Sub
 
 #End Region
@@ -331,6 +340,7 @@ Public Class BmpChart
         Dim fig As AxFigure = New AxFigure(False)
 
         Call fig.Resize(123, 123, isdate)
+        Call AxisAuto(fig)
         Call fig.FrameRedraw()
 
         For Each ser As AxSeries In displayedserieslist
@@ -339,7 +349,6 @@ Public Class BmpChart
             Call fig.DrawLines(ser.Points)
         Next
 
-        Call AxisAuto()
         Call fig.Save(filename)
     End Sub
 
@@ -350,7 +359,10 @@ Public Class BmpChart
     ''' <summary>
     ''' Autofit ?the axis to the data.
     ''' </summary>
-    Private Sub AxisAuto()
+    ''' <param name="fig">The figure to fit; Nothing fits the on-screen one.</param>
+    ''' <param name="locked">Take the Default* limits as when AxisLocked is set.</param>
+    Private Sub AxisAuto(Optional fig As AxFigure = Nothing, Optional locked As Boolean = False)
+        If fig Is Nothing Then fig = Me.fig
         Dim x1 As Double = Double.NaN
         Dim x2 As Double = Double.NaN
         Dim y1 As Double = Double.NaN
@@ -361,7 +373,7 @@ Public Class BmpChart
 
         ' When locked, Y always takes DefaultYminValue and DefaultYmaxValue; DefaultYminAuto and
         ' DefaultYmaxAuto are never read here.
-        If AxisLocked = False Then
+        If AxisLocked = False AndAlso Not locked Then
             'Autofit
             fig.AxisSet(x1, x2, y1, y2)
         Else 'lock axis to defaults wherever not set to auto-fit
