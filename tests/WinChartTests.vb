@@ -14,6 +14,14 @@ Public Class WinChartTests
         Return s
     End Function
 
+    ''' <summary>A new series shown on the chart and targeted by its zoom.</summary>
+    Private Shared Function ShowTargeted(wc As WinChart, ParamArray ys As Double()) As AxSeries
+        Dim s = NewSeries(ys)
+        wc.AddSeries(s, True, True)
+        wc.ZoomTargetSeries(s)
+        Return s
+    End Function
+
     Private Shared Function Names(wc As WinChart) As String()
         Return wc.Chart.Series.Select(Function(s) s.Name).ToArray
     End Function
@@ -64,10 +72,8 @@ Public Class WinChartTests
     <Fact>
     Sub ZoomTargetSeriesFitsThatSeriesAndFollowsItsNewPoints()
         Dim wc As New WinChart(Nothing, False)
-        Dim target = NewSeries(2, 20), other = NewSeries(-50, 50, 0)
-        wc.AddSeries(target, True, True)
-        wc.AddSeries(other, True, True)
-        wc.ZoomTargetSeries(target)
+        wc.AddSeries(NewSeries(-50, 50, 0), True, True)
+        Dim target = ShowTargeted(wc, 2, 20)
         Dim area = wc.Chart.ChartAreas(0)
         Assert.Equal({target.XMin, target.XMax, Double.NaN}, Limits(area.AxisX))
         ' Span 18: a label step of 3 from ceil(20 + 3) = 23 down eight steps.
@@ -80,22 +86,16 @@ Public Class WinChartTests
     <Fact>
     Sub AFlatTargetIsPaddedToASpanOfOneAndAMinute()
         Dim wc As New WinChart(Nothing, False)
-        Dim flat = NewSeries(1, 1.25)
-        wc.AddSeries(flat, True, True)
-        wc.ZoomTargetSeries(flat)
+        ShowTargeted(wc, 1, 1.25)
         Assert.Equal({0.5, 1.75, Double.NaN}, Limits(wc.Chart.ChartAreas(0).AxisY))
-        Dim dot = NewSeries(7)
-        wc.AddSeries(dot, True, True)
-        wc.ZoomTargetSeries(dot)
+        ShowTargeted(wc, 7)
         Assert.Equal({t0.ToOADate, t0.AddMinutes(1).ToOADate, Double.NaN}, Limits(wc.Chart.ChartAreas(0).AxisX))
     End Sub
 
     <Fact>
     Sub ZoomAutoLeavesEveryLimitToTheChartAndStopsFollowingTheTarget()
         Dim wc As New WinChart(Nothing, False)
-        Dim target = NewSeries(2, 20)
-        wc.AddSeries(target, True, True)
-        wc.ZoomTargetSeries(target)
+        Dim target = ShowTargeted(wc, 2, 20)
         wc.ZoomAuto()
         target.AddPoint(New AxPoint(t0.AddMinutes(10).ToOADate, 30))
         Dim area = wc.Chart.ChartAreas(0)
