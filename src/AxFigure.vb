@@ -46,6 +46,7 @@ Friend Class AxFigure
     ''' The axes are made on the first call; later calls only resize them, keeping their ranges.
     ''' </summary>
     Friend Sub Resize(width As Integer, height As Integer, isdate As Boolean)
+        bmp?.Dispose()
         bmp = New Bitmap(Math.Max(1, width), Math.Max(1, height))
         Plot = Rectangle.FromLTRB(LabelH + TickLabelW, TitleH + PadTop, width - PadRight, height - LabelH - TickLabelH)
         If XAxis Is Nothing Then
