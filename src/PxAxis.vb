@@ -75,7 +75,7 @@ Friend Class Axis_OADate
             Dim previousWhole As Double = -1
             For i As Integer = 0 To PxSize - 1
                 Dim pixelUnitValue As Double = i * UnitsPerPx + Min
-                Dim unitCount As Double = pixelUnitValue / roundNumber
+                Dim unitCount As Double = CLng(pixelUnitValue / roundNumber)
                 If unitCount = previousWhole Then
                     Continue For
                 Else

@@ -12,10 +12,8 @@ Friend Class Tick_OADate
             ' then leaves an empty label.
             Dim style_datetime As Date = Date.FromOADate(oadate)
 
-            Dim tempdate As New Date(0, 0, 1)
-            'Not simply 1 because that'll be 30 December 1899, whereas
-            'we'd like 28 April 1900, and this somehow makes a huge difference
-            Dim sixdays As Double = tempdate.ToOADate
+            ' OADate spans are counted in days.
+            Dim sixdays As Double = 6
 
             If axisSpan < sixdays Then
                 'less than a few days, just show hh:mm:ss

@@ -199,6 +199,7 @@ Public Class WinChart
                     Chart.Series.Remove(series.CompressedSeries)
                 End If
             End If
+            If series Is zoomedseries Then zoomedseries = Nothing
             If Not TestIfBlankChart() = 0 Then
                 'BlankChart, add default point
                 ApplyBlankChart()
@@ -207,7 +208,6 @@ Public Class WinChart
                 If Chart.Series.Contains(defaultseries) Then Chart.Series.Remove(defaultseries)
 
                 'rezoom if the chart did not originally had a defined series (need to do this after the default series is removed
-                If series Is zoomedseries Then zoomedseries = Nothing
                 If zoomedseries Is Nothing And Not customzoom Then
                     ZoomAuto()
                 End If
@@ -224,6 +224,7 @@ Public Class WinChart
         Next
         Chart.Series.Clear()
         _serieslist.Clear()
+        zoomedseries = Nothing
         ApplyBlankChart()
     End Sub
     ''' <summary>
@@ -270,7 +271,8 @@ Public Class WinChart
                         Dim ymax As Double = zoomedseries.YMax
                         Zoom(xmin, xmax, ymin, ymax, True)
                     Else
-                        Zoom(Now.ToOADate, Now.ToOADate, -1, 1, True)
+                        Dim nowdate As Double = Now.ToOADate
+                        Zoom(nowdate, nowdate, -1, 1, True)
                     End If
                 End If
             End If
