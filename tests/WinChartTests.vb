@@ -22,6 +22,12 @@ Public Class WinChartTests
         Return s
     End Function
 
+    ''' <summary>A point ten minutes after t0 in a series the chart must not follow.</summary>
+    Private Shared Sub AssertNotFollowed(wc As WinChart, s As AxSeries)
+        s.AddPoint(New AxPoint(t0.AddMinutes(10).ToOADate, 30))
+        Assert.True(Double.IsNaN(wc.Chart.ChartAreas(0).AxisX.Minimum))
+    End Sub
+
     Private Shared Function Names(wc As WinChart) As String()
         Return wc.Chart.Series.Select(Function(s) s.Name).ToArray
     End Function
@@ -54,8 +60,7 @@ Public Class WinChartTests
         Assert.Equal({b.CompressedSeries}, wc.Chart.Series)
         ' Hiding the target drops it, so its new points no longer zoom the chart.
         wc.HideSeries(b)
-        b.AddPoint(New AxPoint(t0.AddMinutes(10).ToOADate, 30))
-        Assert.True(Double.IsNaN(wc.Chart.ChartAreas(0).AxisX.Minimum))
+        AssertNotFollowed(wc, b)
         wc.RemoveSeries(b)
         Assert.Equal({"default"}, Names(wc))
         Assert.Equal({a}, wc.SeriesList)
@@ -70,8 +75,7 @@ Public Class WinChartTests
         Assert.Equal({"default"}, Names(wc))
         ' Added again, the cleared target no longer zooms the chart.
         wc.AddSeries(target, True, True)
-        target.AddPoint(New AxPoint(t0.AddMinutes(10).ToOADate, 30))
-        Assert.True(Double.IsNaN(wc.Chart.ChartAreas(0).AxisX.Minimum))
+        AssertNotFollowed(wc, target)
         wc.Dispose()
         Assert.Empty(wc.SeriesList)
         Assert.Equal({"default"}, Names(wc))
@@ -105,7 +109,7 @@ Public Class WinChartTests
         Dim wc As New WinChart(Nothing, False)
         Dim target = ShowTargeted(wc, 2, 20)
         wc.ZoomAuto()
-        target.AddPoint(New AxPoint(t0.AddMinutes(10).ToOADate, 30))
+        AssertNotFollowed(wc, target)
         Dim area = wc.Chart.ChartAreas(0)
         Assert.All(Limits(area.AxisX).Concat(Limits(area.AxisY)), Sub(v) Assert.True(Double.IsNaN(v)))
         ' With CapYMaxAt0 the top of Y stays at 0.
