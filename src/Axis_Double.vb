@@ -122,14 +122,14 @@ Friend Class Axis_Double
         ' 7.5, 5, 2.5, 1 in each decade.
         Dim factor As Double = 4 / 3
         Dim number As Double = 1000000000000
-        Dim a As Double
+        Dim nextNumber As Double
 
         ' Main returns the smallest candidate above target, secondary the largest not above it;
         ' below 1e-11 the floor value is returned.
         Do While number > 0.00000000001
-            a = number / factor
+            nextNumber = number / factor
             If major Then
-                If a <= target Then
+                If nextNumber <= target Then
                     Return number
                 End If
             Else
@@ -140,7 +140,7 @@ Friend Class Axis_Double
 
             'many a step after another
             'lets try them all!
-            number = a
+            number = nextNumber
             If factor = 4 / 3 Then
                 factor = 1.5
             ElseIf factor = 1.5 Then

@@ -111,26 +111,24 @@ Friend Class Axis_OADate
     ''' target 6e9 gives 1e10 for major. A target below 1 gives 1.
     ''' </summary>
     Private Function RoundDateNear(target As Double, major As Boolean) As Double
-        Dim no As Double = 2
-        Dim nov As Double = 10 ^ 18
-        Dim nvos As Double
-        Dim pre As Double = 0
-        Do While nov > 1
-            nvos = nov / no
+        Dim divisor As Double = 2
+        Dim candidate As Double = 10 ^ 18
+        Dim nextCandidate As Double
+        Do While candidate > 1
+            nextCandidate = candidate / divisor
             If major Then
-                If nvos <= target Then
+                If nextCandidate <= target Then
                     Exit Do
                 End If
             Else
-                If nov <= target Then
+                If candidate <= target Then
                     Exit Do
                 End If
             End If
-            nov = nvos
-            no = If(no = 2, 5, 2)
-            pre += 1
+            candidate = nextCandidate
+            divisor = If(divisor = 2, 5, 2)
         Loop
-        Return nov
+        Return candidate
     End Function
     ''' <summary>
     ''' zoomFrac &gt; 1 narrows the range around the unchanged center, and zoomFrac &lt; 1 widens
@@ -248,26 +246,24 @@ Friend Class Axis_DateTick
     ''' the next divisor.
     ''' </summary>
     Private Function RoundDateNear(target As Long, major As Boolean) As Double
-        Dim no As Long = 2
-        Dim nov As Long = 10 ^ 18
-        Dim nvos As Long
-        Dim pre As Long = 0
-        Do While nov > 1
-            nvos = CLng(nov / no)
+        Dim divisor As Long = 2
+        Dim candidate As Long = 10 ^ 18
+        Dim nextCandidate As Long
+        Do While candidate > 1
+            nextCandidate = CLng(candidate / divisor)
             If major Then
-                If nvos <= target Then
+                If nextCandidate <= target Then
                     Exit Do
                 End If
             Else
-                If nov <= target Then
+                If candidate <= target Then
                     Exit Do
                 End If
             End If
-            nov = nvos
-            no = If(no = 2, 5, 2)
-            pre += 1
+            candidate = nextCandidate
+            divisor = If(divisor = 2, 5, 2)
         Loop
-        Return nov
+        Return candidate
     End Function
     Friend Sub Zoom(zoomFrac As Double)
         Dim zoomedSpan = CLng(Span / zoomFrac)
