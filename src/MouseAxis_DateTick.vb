@@ -40,14 +40,14 @@ Friend Class MouseAxis_DateTick
         ' center. Example: a drag of one full span gives 0.5, dividing the span by about 3.16.
         Dim PositionX = dx / (Math.Abs(dx) + XAxStart.Span)
         Dim PositionY = dy / (Math.Abs(dy) + YAxStart.Span)
-        Dim _xSpanZoomed = CLng(XAxStart.Span / (10 ^ PositionX))
-        Dim _ySpanZoomed = YAxStart.Span / (10 ^ PositionY)
+        Dim xSpanZoomed = CLng(XAxStart.Span / (10 ^ PositionX))
+        Dim ySpanZoomed = YAxStart.Span / (10 ^ PositionY)
         Dim xCenter As Long = XAxStart.Center
         Dim yCenter = YAxStart.Center
-        _X1 = CLng(xCenter - _xSpanZoomed / 2)
-        _X2 = CLng(xCenter + _xSpanZoomed / 2)
-        _Y1 = yCenter - _ySpanZoomed / 2
-        _Y2 = yCenter + _ySpanZoomed / 2
+        _X1 = CLng(xCenter - xSpanZoomed / 2)
+        _X2 = CLng(xCenter + xSpanZoomed / 2)
+        _Y1 = yCenter - ySpanZoomed / 2
+        _Y2 = yCenter + ySpanZoomed / 2
     End Sub
     Private Sub Zoom1(xMouseNow As Integer, yMouseNow As Integer) Implements IMouseAxis.Zoom
         Zoom(xMouseNow, yMouseNow)

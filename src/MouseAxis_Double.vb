@@ -38,14 +38,14 @@ Friend Class MouseAxis_Double
         ' by less than 10x around the start center. Opposite drags widen it by less than 10x.
         Dim PositionX = dx / (Math.Abs(dx) + XAxStart.Span)
         Dim PositionY = dy / (Math.Abs(dy) + YAxStart.Span)
-        Dim _xSpanZoomed = XAxStart.Span / (10 ^ PositionX)
-        Dim _ySpanZoomed = YAxStart.Span / (10 ^ PositionY)
+        Dim xSpanZoomed = XAxStart.Span / (10 ^ PositionX)
+        Dim ySpanZoomed = YAxStart.Span / (10 ^ PositionY)
         Dim xCenter As Double = XAxStart.Center
         Dim yCenter = YAxStart.Center
-        _X1 = xCenter - _xSpanZoomed / 2
-        _X2 = xCenter + _xSpanZoomed / 2
-        _Y1 = yCenter - _ySpanZoomed / 2
-        _Y2 = yCenter + _ySpanZoomed / 2
+        _X1 = xCenter - xSpanZoomed / 2
+        _X2 = xCenter + xSpanZoomed / 2
+        _Y1 = yCenter - ySpanZoomed / 2
+        _Y2 = yCenter + ySpanZoomed / 2
     End Sub
     Private Sub Zoom1(xMouseNow As Integer, yMouseNow As Integer) Implements IMouseAxis.Zoom
         Zoom(xMouseNow, yMouseNow)

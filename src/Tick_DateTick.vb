@@ -12,9 +12,7 @@ Friend Class Tick_DateTick
         _PosPixel = pixel
         Try
             Dim d As Date = New Date(dateticks)
-            Dim t0d As New TimeSpan(1, 0, 0, 0)
-            Dim daysInTicks As Long = t0d.Ticks
-            If axisSpan < daysInTicks Then
+            If axisSpan < TimeSpan.TicksPerDay Then
                 Label = d.ToString("HH:mm:ss")
             Else
                 Label = d.ToString("MM/dd HH:mm:ss")

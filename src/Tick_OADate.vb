@@ -10,20 +10,19 @@ Friend Class Tick_OADate
         Try
             ' FromOADate throws for values outside the supported OADate range; the Catch below
             ' then leaves an empty label.
-            Dim style_datetime As Date = Date.FromOADate(oadate)
+            Dim tickdate As Date = Date.FromOADate(oadate)
 
             ' OADate spans are counted in days.
             Dim sixdays As Double = 6
 
             If axisSpan < sixdays Then
                 'less than a few days, just show hh:mm:ss
-                _Label = style_datetime.ToString("HH:mm:ss")
+                _Label = tickdate.ToString("HH:mm:ss")
             Else
                 'more than a few days, show the date as well
-                _Label = style_datetime.ToString("MM/dd HH:mm:ss")
+                _Label = tickdate.ToString("MM/dd HH:mm:ss")
             End If
         Catch ex As Exception
-            'apparently, this happens. Usually because of an attempt to create a date prior to 1 Jan, 1900
             _Label = ""
         End Try
     End Sub
