@@ -3,10 +3,6 @@ Imports System.Collections.ObjectModel
 Imports System.Windows.Threading
 Imports System.IO
 
-#Disable Warning BC42105 ' Unable to find Function to use as event handler in current object.
-#Disable Warning BC42106 ' Unable to find Sub to use as event handler in current object.
-
-
 Public Class WinChart
     Implements IAxChart
     ''' <summary>
@@ -265,11 +261,7 @@ Public Class WinChart
                     ' Y from -1 to 1. The auto interval turns that into -2..2 with a step of
                     ' 1.
                     If zoomedseries.CompressedSeries.Points.Count > 0 Then
-                        Dim xmin As Double = zoomedseries.XMin
-                        Dim xmax As Double = zoomedseries.XMax
-                        Dim ymin As Double = zoomedseries.YMin
-                        Dim ymax As Double = zoomedseries.YMax
-                        Zoom(xmin, xmax, ymin, ymax, True)
+                        Zoom(zoomedseries.XMin, zoomedseries.XMax, zoomedseries.YMin, zoomedseries.YMax, True)
                     Else
                         Dim nowdate As Double = Now.ToOADate
                         Zoom(nowdate, nowdate, -1, 1, True)
@@ -281,17 +273,13 @@ Public Class WinChart
     Public Sub ZoomAuto() Implements IAxChart.ZoomAuto
         zoomedseries = Nothing
         customzoom = False
-        Dim xmin As Double = Double.NaN
-        Dim xmax As Double = Double.NaN
-        Dim ymin As Double = Double.NaN
-        Dim ymax As Double = Double.NaN
-        Zoom(xmin, xmax, ymin, ymax, True)
+        Zoom(Double.NaN, Double.NaN, Double.NaN, Double.NaN, True)
     End Sub
 
     Public Sub ZoomCustom() Implements IAxChart.ZoomCustom
         zoomedseries = Nothing
         customzoom = True
-        Dim now As DateTime = Date.FromOADate(DefaultXValue)
+        Dim defaultdate As DateTime = Date.FromOADate(DefaultXValue)
         Dim xmin As Double = Double.NaN
         Dim xmax As Double = Double.NaN
         Dim ymin As Double = Double.NaN
@@ -299,8 +287,8 @@ Public Class WinChart
         ' The X bounds are minute offsets from DefaultXValue. With the defaults -5 and 25, the
         ' window runs from 5 minutes before that moment to 25 minutes after it. An Auto flag
         ' leaves that bound NaN, so the chart scales it itself.
-        If Not DefaultXminAuto Then xmin = now.AddMinutes(DefaultXminValue).ToOADate
-        If Not DefaultXmaxAuto Then xmax = now.AddMinutes(DefaultXmaxValue).ToOADate
+        If Not DefaultXminAuto Then xmin = defaultdate.AddMinutes(DefaultXminValue).ToOADate
+        If Not DefaultXmaxAuto Then xmax = defaultdate.AddMinutes(DefaultXmaxValue).ToOADate
         If Not DefaultYminAuto Then ymin = DefaultYminValue
         If Not DefaultYmaxAuto Then ymax = DefaultYmaxValue
         ' Passing False keeps the configured Y bounds exactly, without rounding them to label
@@ -388,7 +376,7 @@ Public Class WinChart
         Using ms As New MemoryStream
             Chart.Width = width
             Chart.Height = height
-            Chart.SaveImage(ms, System.Windows.Forms.DataVisualization.Charting.ChartImageFormat.Bmp)
+            Chart.SaveImage(ms, ChartImageFormat.Bmp)
             ' SaveImage leaves the stream positioned at its end. Without rewinding, the
             ' decoder would read nothing.
             ms.Position = 0
@@ -408,7 +396,3 @@ Public Class WinChart
         ClearSeries()
     End Sub
 End Class
-
-
-#Enable Warning BC42105 ' Unable to find Function to use as event handler in current object.
-#Enable Warning BC42106 ' Unable to find Sub to use as event handler in current object.
