@@ -1,12 +1,11 @@
 Imports System.Drawing.Imaging
 
 ''' <summary>
-''' ''' <para/>
 ''' Call Render() to (re)draw the chart to the ChartImage.
 ''' Set AxisLocked False or True to pause rendering while making changes.
 ''' This also prevents AxisLocked while manually changing a mouse bound via the mouse drag events. 
 ''' Set Default* prior to unlocking the Axis to set the desired axis view of the config.
-''' ''' </summary>
+''' </summary>
 Public Class BmpChart
     Implements IAxChart
 
@@ -357,7 +356,7 @@ Public Class BmpChart
 #Region "System functions: Automatic axis scaling, gathering bounds of data series and rendering everything to the chart image"
 
     ''' <summary>
-    ''' Autofit ?the axis to the data.
+    ''' Autofit the axis to the data.
     ''' </summary>
     ''' <param name="fig">The figure to fit; Nothing fits the on-screen one.</param>
     ''' <param name="locked">Take the Default* limits as when AxisLocked is set.</param>
@@ -402,36 +401,36 @@ Public Class BmpChart
     ''' <summary>
     ''' Loop through each point in each series and find the minimum/maximum
     ''' </summary>
-    Private Sub GetMinMax(aps As AxSeries, ByRef x1 As Double, ByRef x2 As Double, ByRef y1 As Double, ByRef y2 As Double)
+    Private Sub GetMinMax(series As AxSeries, ByRef x1 As Double, ByRef x2 As Double, ByRef y1 As Double, ByRef y2 As Double)
         ' NaN in an accumulator means unset: the first series with points seeds it, and later NaN
         ' values from a series never replace a number.
-        If aps Is Nothing Then Exit Sub
+        If series Is Nothing Then Exit Sub
 
         ' Empty series leave the bounds unchanged.
-        If aps.Points.Count > 0 Then
+        If series.Points.Count > 0 Then
 
             If Double.IsNaN(x1) Then
-                x1 = aps.XMin
-            ElseIf Double.IsNaN(aps.XMin) = False AndAlso aps.XMin < x1 Then
-                x1 = aps.XMin
+                x1 = series.XMin
+            ElseIf Double.IsNaN(series.XMin) = False AndAlso series.XMin < x1 Then
+                x1 = series.XMin
             End If
 
             If Double.IsNaN(x2) Then
-                x2 = aps.XMax
-            ElseIf Double.IsNaN(aps.XMax) = False AndAlso aps.XMax > x2 Then
-                x2 = aps.XMax
+                x2 = series.XMax
+            ElseIf Double.IsNaN(series.XMax) = False AndAlso series.XMax > x2 Then
+                x2 = series.XMax
             End If
 
             If Double.IsNaN(y1) Then
-                y1 = aps.YMin
-            ElseIf Double.IsNaN(aps.YMin) = False AndAlso aps.YMin < y1 Then
-                y1 = aps.YMin
+                y1 = series.YMin
+            ElseIf Double.IsNaN(series.YMin) = False AndAlso series.YMin < y1 Then
+                y1 = series.YMin
             End If
 
             If Double.IsNaN(y2) Then
-                y2 = aps.YMax
-            ElseIf Double.IsNaN(aps.YMax) = False AndAlso aps.YMax > y2 Then
-                y2 = aps.YMax
+                y2 = series.YMax
+            ElseIf Double.IsNaN(series.YMax) = False AndAlso series.YMax > y2 Then
+                y2 = series.YMax
             End If
 
         End If
@@ -515,7 +514,7 @@ Public Class BmpChart
 
 #End Region
 
-#Region "(New) IDisposable implementation"
+#Region "Dispose"
     ''' <summary>
     ''' Only detaches the handlers; fig and ChartImage.Source are left as they are.
     ''' </summary>
